@@ -216,7 +216,8 @@ Partial Class MainForm
         '
         Me.ConPort.BaudRate = 115200
         Me.ConPort.ReadTimeout = 2000
-        Me.ConPort.ReceivedBytesThreshold = 21
+        'Mono's SerialPort does not implement this setter (it never raises DataReceived either).
+        If Type.GetType("Mono.Runtime") Is Nothing Then Me.ConPort.ReceivedBytesThreshold = 21
         Me.ConPort.WriteBufferSize = 4096
         '
         'MainForm
