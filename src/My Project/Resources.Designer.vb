@@ -22,108 +22,93 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend ReadOnly Property download() As System.Drawing.Bitmap
+        Friend ReadOnly Property download() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("download", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("download", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property upload() As System.Drawing.Bitmap
+        Friend ReadOnly Property upload() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("upload", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("upload", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property openvmu() As System.Drawing.Bitmap
+        Friend ReadOnly Property openvmu() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("openvmu", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("openvmu", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property beep() As System.Drawing.Bitmap
+        Friend ReadOnly Property beep() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("beep", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("beep", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property clock() As System.Drawing.Bitmap
+        Friend ReadOnly Property clock() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("clock", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("clock", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property rumble() As System.Drawing.Bitmap
+        Friend ReadOnly Property rumble() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("rumble", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("rumble", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property controller() As System.Drawing.Bitmap
+        Friend ReadOnly Property controller() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("controller", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("controller", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property controllerVMU() As System.Drawing.Bitmap
+        Friend ReadOnly Property controllerVMU() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("controllerVMU", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("controllerVMU", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property noconnection() As System.Drawing.Bitmap
+        Friend ReadOnly Property noconnection() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("noconnection", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("noconnection", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property Information() As System.Drawing.Bitmap
+        Friend ReadOnly Property Information() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Information", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("Information", resourceCulture), Bitmap)
             End Get
         End Property
 
-        Friend ReadOnly Property darrow() As System.Drawing.Bitmap
+        Friend ReadOnly Property darrow() As Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("darrow", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("darrow", resourceCulture), Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property ViGEmBusSetup_x64() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("ViGEmBusSetup_x64", resourceCulture)
-                Return CType(obj, Byte())
+                Return CType(ResourceManager.GetObject("ViGEmBusSetup_x64", resourceCulture), Byte())
             End Get
         End Property
 
         Friend ReadOnly Property ViGEmBusSetup_x86() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("ViGEmBusSetup_x86", resourceCulture)
-                Return CType(obj, Byte())
+                Return CType(ResourceManager.GetObject("ViGEmBusSetup_x86", resourceCulture), Byte())
             End Get
         End Property
 
         Friend ReadOnly Property classicvmu() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("classicvmu", resourceCulture)
-                Return CType(obj, Byte())
+                Return CType(ResourceManager.GetObject("classicvmu", resourceCulture), Byte())
             End Get
         End Property
 
         Friend ReadOnly Property vmuexplorer() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("vmuexplorer", resourceCulture)
-                Return CType(obj, Byte())
+                Return CType(ResourceManager.GetObject("vmuexplorer", resourceCulture), Byte())
             End Get
         End Property
     End Module
