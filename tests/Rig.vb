@@ -86,6 +86,26 @@ Public Class Rig
                                               {GetType(IO.Ports.SerialDataReceivedEventArgs)}, Nothing).Invoke(Form.ConPort, {Nothing})
     End Sub
 
+    'Waits for the VMU explorer that the form starts, closes it, and gives its command line.
+    Public Shared Function CloseExplorer() As Task(Of String)
+        Return Task.Run(Function()
+                            Dim deadline = Date.Now.AddSeconds(60)
+                            While Date.Now < deadline
+                                For Each proc In Directory.GetDirectories("/proc").Where(Function(d) Char.IsDigit(Path.GetFileName(d)(0)))
+                                    Dim line = ""
+                                    Try : line = File.ReadAllText(proc + "/cmdline").Replace(vbNullChar, " ") : Catch : End Try
+                                    If line.Contains("vmuexplorer.exe") Then
+                                        Threading.Thread.Sleep(1000)
+                                        Process.GetProcessById(CInt(Path.GetFileName(proc))).Kill()
+                                        Return line
+                                    End If
+                                Next
+                                Threading.Thread.Sleep(50)
+                            End While
+                            Return ""
+                        End Function)
+    End Function
+
     'Runs the message loop until the condition holds or the time is up; gives the condition.
     Public Shared Function Pump(condition As Func(Of Boolean), Optional seconds As Double = 15) As Boolean
         Dim deadline = Date.Now.AddSeconds(seconds)
@@ -97,6 +117,7 @@ Public Class Rig
     End Function
 
     Private Sub Answer(sender As Object, e As EventArgs)
+        answered.RemoveWhere(Function(f) Not f.Visible) 'a dialog object shows the same form again
         For Each dialog In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot Form AndAlso Not answered.Contains(f)).ToList()
             answered.Add(dialog)
             Dim buttons = dialog.Controls.OfType(Of Button)()

@@ -16,7 +16,7 @@ Public Class Controller
     Private Shared busy As Boolean
     Private Shared ReadOnly card(131071) As Byte
     Private Shared lastBlock As Integer = &HFFFF
-    Private Shared blocksStored As Integer
+    Private Shared ReadOnly blocksStored As New HashSet(Of Integer)
     Private Shared slots As Byte = 35, lt As Byte, rt As Byte, sx As Byte = 128, sy As Byte = 128
     Private Shared buttons10 As Byte = &HFF, buttons11 As Byte = &HFF
 
@@ -110,8 +110,8 @@ Public Class Controller
             If head = "SYNCVMU" Then
                 SendCard()
             ElseIf head = "SYNCEND" Then
-                Console.WriteLine("restore: ended, " & blocksStored & " blocks stored")
-                blocksStored = 0
+                Console.WriteLine("restore: ended, " & blocksStored.Count & " blocks stored")
+                blocksStored.Clear()
             ElseIf 4 + 4 * p(0) > 524 OrElse p(4 + 4 * p(0)) <> XorOf(p, 0, 4 + 4 * p(0)) Then
                 Console.WriteLine("bad checksum: packet ignored")
             Else
@@ -135,9 +135,9 @@ Public Class Controller
     End Sub
 
     Private Shared Sub StoreBlock(p As Byte())
-        If blocksStored = 0 Then Console.WriteLine("restore: receiving blocks")
+        If blocksStored.Count = 0 Then Console.WriteLine("restore: receiving blocks")
         Array.Copy(p, 12, card, p(8) * 512, 512)
-        blocksStored += 1
+        blocksStored.Add(p(8))
         SyncLock writeLock
             lastBlock = p(8)
             SendFrame()
