@@ -1,15 +1,8 @@
 Public Class PadTests
-    Private Shared Function Connected(rig As Rig) As MainForm
-        Dim form = rig.Open()
-        rig.Connect()
-        Assert.True(Rig.Pump(Function() rig.Printed.ToString().Contains("Xbox360 LeftThumbY")))
-        Return form
-    End Function
-
     <Fact>
     Sub PadIsShownAndMirroredToTheVirtualPad()
         Using rig As New Rig("A START LT=255 SX=0 SY=255")
-            Dim form = Connected(rig)
+            Dim form = rig.OpenConnected()
             Dim printed = rig.Printed.ToString()
             For Each line In {"Xbox360 A True", "Xbox360 B False", "Xbox360 Start True", "Xbox360 LeftTrigger 255", "Xbox360 RightTrigger 0",
                               "Xbox360 LeftThumbX -32640", "Xbox360 LeftThumbY -32385"}
@@ -34,7 +27,7 @@ Public Class PadTests
     <Fact>
     Sub DataReceivedTakesGoodFramesOnly()
         Using rig As New Rig()
-            Dim form = Connected(rig)
+            Dim form = rig.OpenConnected()
             rig.StopController()
             rig.RaiseDataReceived()
             Dim bad = Frame(&HDF) 'Down
@@ -55,7 +48,7 @@ Public Class PadTests
     <Fact>
     Sub VmuAreaOpensTheVmuMenu()
         Using rig As New Rig()
-            Dim form = Connected(rig)
+            Dim form = rig.OpenConnected()
             Rig.Raise(form.DevicePicture, "OnMouseMove", Rig.Mouse(130, 80))
             Assert.Equal(Cursors.Hand, form.DevicePicture.Cursor)
             Rig.Raise(form.DevicePicture, "OnMouseDown", Rig.Mouse(130, 80))
@@ -71,7 +64,7 @@ Public Class PadTests
     <Fact>
     Sub BeeperClockAndRumbleReachTheController()
         Using rig As New Rig()
-            Dim form = Connected(rig)
+            Dim form = rig.OpenConnected()
             For Each icon In {form.BeeperImage, form.RumbleImage}
                 Rig.Raise(icon, "OnMouseDown", Rig.Mouse(5, 5))
                 Rig.Raise(icon, "OnMouseUp", Rig.Mouse(5, 5))
@@ -80,8 +73,8 @@ Public Class PadTests
             Assert.StartsWith("Success|VMU Time Set to", rig.Dialogs.Last())
             Assert.True(Rig.Pump(Function() rig.SaidCount("clock:") = 1))
             Assert.Equal({"beeper: condition 00-00-64-C8", "beeper: condition 00-00-00-00", "rumble: condition 00-08-50-10", "rumble: condition 00-0F-00-10"},
-                         rig.Said.Where(Function(l) l.StartsWith("beeper") OrElse l.StartsWith("rumble")))
-            Assert.StartsWith("clock: set to " + Date.Today.ToString("yyyy-MM-dd"), rig.Said.Last(Function(l) l.StartsWith("clock:")))
+                         rig.SaidLines("beeper").Concat(rig.SaidLines("rumble")))
+            Assert.StartsWith("clock: set to " + Date.Today.ToString("yyyy-MM-dd"), rig.SaidLines("clock:").Single())
         End Using
     End Sub
 End Class

@@ -31,7 +31,7 @@ Public Class Rig
         answerer.Start()
     End Sub
 
-    Public Sub StartController(padState As String, Optional card As String = Nothing)
+    Private Sub StartController(padState As String, Optional card As String = Nothing)
         controller = Process.Start(New ProcessStartInfo("mono", "controller.exe controller-link COM7 " + card) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
         AddHandler controller.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then SyncLock Said : Said.Add(e.Data) : End SyncLock
@@ -45,16 +45,20 @@ Public Class Rig
     End Sub
 
     'Sets the controller's pad state and waits until it has taken it.
-    Public Sub Pad(state As String)
+    Private Sub Pad(state As String)
         Dim before = SaidCount("pad:")
         controller.StandardInput.WriteLine(state)
         Assert.True(Pump(Function() SaidCount("pad:") > before), "the controller stand-in did not start")
     End Sub
 
-    Public Function SaidCount(start As String) As Integer
+    Public Function SaidLines(start As String) As List(Of String)
         SyncLock Said
-            Return Said.Where(Function(l) l.StartsWith(start)).Count()
+            Return Said.Where(Function(l) l.StartsWith(start)).ToList()
         End SyncLock
+    End Function
+
+    Public Function SaidCount(start As String) As Integer
+        Return SaidLines(start).Count
     End Function
 
     Public Function Open(Optional lastPort As String = "") As MainForm
@@ -70,6 +74,15 @@ Public Class Rig
         Form.ConnectMenuItem.PerformClick()
         Pump(Function() False, 0.3)
     End Sub
+
+    'Opens the form and connects it; gives it once the pad has been drawn.
+    Public Function OpenConnected() As MainForm
+        Open()
+        Connect()
+        Assert.Equal("Connected", Form.ConnectMenuItem.Text)
+        Assert.True(Pump(Function() Printed.ToString().Contains("Xbox360 LeftThumbY")))
+        Return Form
+    End Function
 
     'Raises a protected event method of a control (OnMouseDown, OnClick...) as Windows Forms does.
     Public Shared Sub Raise(control As Control, method As String, args As EventArgs)

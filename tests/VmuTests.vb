@@ -7,13 +7,6 @@ Public Class VmuTests
         Return file
     End Function
 
-    Private Shared Function Connected(rig As Rig) As MainForm
-        Dim form = rig.Open()
-        rig.Connect()
-        Assert.Equal("Connected", form.ConnectMenuItem.Text)
-        Return form
-    End Function
-
     'Saves through the menu into a new file; gives the explorer's command line.
     Private Shared Function Save(rig As Rig) As String
         rig.FilePath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "saved.vmu")
@@ -27,7 +20,7 @@ Public Class VmuTests
     Sub SaveVmuWritesTheCardAndOpensTheExplorer()
         Dim original = Card(1)
         Using rig As New Rig(card:=original)
-            Connected(rig)
+            rig.OpenConnected()
             Dim explorer = Save(rig)
             Assert.Equal(File.ReadAllBytes(original), File.ReadAllBytes(rig.FilePath))
             Assert.Contains("Checksum retries: 0|VMU saved successfully", rig.Dialogs)
@@ -39,7 +32,7 @@ Public Class VmuTests
     <Fact>
     Sub RestoreVmuSendsTheCardAndRefusesOtherSizes()
         Using rig As New Rig(card:=Card(1))
-            Dim form = Connected(rig)
+            Dim form = rig.OpenConnected()
             rig.FilePath = Card(3, 131071)
             form.RestoreVMUMenuItem.PerformClick()
             Assert.Equal("Error|Selected file appears not to be a valid VMU.", rig.Dialogs.Last())
