@@ -31,8 +31,7 @@ Public Class ConnectTests
     <Fact>
     Sub ConnectWhileConnectedDisconnects()
         Using rig As New Rig()
-            Dim form = rig.Open()
-            rig.Connect()
+            Dim form = rig.OpenConnected()
             Assert.True(form.ConPort.IsOpen)
             rig.Connect()
             Assert.False(form.ConPort.IsOpen)
