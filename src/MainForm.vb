@@ -538,8 +538,8 @@ Public Class MainForm
                 If con_data(0) = 3 And con_data(3) = 8 And CheckUARTFrame(con_data) = True Then
                     Return True
                 End If
-                ConPort.Close()
                 ConPort.DiscardInBuffer()
+                ConPort.Close()
                 Threading.Thread.Sleep(200)
             Next
         Catch ex As Exception

@@ -16,7 +16,7 @@ Public Class PadTests
     End Sub
 
     'A frame: start byte 3, slots 35, 8, buttons of byte 11 (a clear bit is pressed), stick centred.
-    Private Shared Function Frame(buttons11 As Byte) As Byte()
+    Friend Shared Function Frame(buttons11 As Byte) As Byte()
         Dim f As Byte() = {3, 35, 0, 8, 1, 0, 0, 0, 0, 0, &HFF, buttons11, 0, 0, 128, 128, 0, 0, 0, &HFF, &HFF}
         For i = 0 To 15
             f(16) = f(16) Xor f(i)
