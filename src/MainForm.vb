@@ -117,7 +117,9 @@ Public Class MainForm
         ' padwtchdg counts ticks and is zeroed by each valid frame and at the start of a transfer.
         padwtchdg += 1
         'Redraw the pad status image and handle VMU UI elements
-        InvalidatePad()
+        SyncLock con_data
+            InvalidatePad()
+        End SyncLock
         ' Byte 1 equal to 33 or 35 shows the clock and beeper, and 34 or 35 shows rumble, so 35
         ' shows all three. These values must match the checks in the mouse handlers and
         ' InvalidatePad.
@@ -128,7 +130,7 @@ Public Class MainForm
 
     'Data received event handler
     Private Sub ConPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
-        Do While ConPort.IsOpen And ConPort.BytesToRead >= 1
+        Do While ConPort.IsOpen AndAlso ConPort.BytesToRead >= 1
             Try
                 con_rxbf(0) = CType(ConPort.ReadByte(), Byte)
                 ' Any byte other than 3 is dropped, which realigns on the next frame start. This
@@ -141,7 +143,9 @@ Public Class MainForm
                     If con_rxbf(3) = 8 Then 'Check that it's a Read Frame
                         If CheckUARTFrame(con_rxbf) Then 'Check frame integrity
                             ' Only frames that pass both checks replace con_data.
-                            con_rxbf.CopyTo(con_data, 0) 'Copy received read frame to con_data
+                            SyncLock con_data
+                                con_rxbf.CopyTo(con_data, 0) 'Copy received read frame to con_data
+                            End SyncLock
                             padwtchdg = 0 'Reset the watchdog
                         End If
                     End If

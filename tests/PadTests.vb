@@ -42,6 +42,9 @@ Public Class PadTests
             Rig.Pump(Function() False, 0.3)
             Assert.Contains("Xbox360 B True", rig.Printed.ToString())
             Assert.DoesNotContain("Xbox360 Down True", rig.Printed.ToString())
+
+            form.ConPort.Close() 'the port closes while a DataReceived event is on its way
+            rig.RaiseDataReceived()
         End Using
     End Sub
 
