@@ -270,7 +270,7 @@ Public Class MainForm
                     VMUProgress.Text = "Idle"
                     Refresh()
 
-                    OpenVMUExplorer(vmu_sav_dlg.FileName)
+                    OpenVMUExplorer("""" + vmu_sav_dlg.FileName + """")
 
                     AddHandler ConPort.DataReceived, AddressOf ConPort_DataReceived
 

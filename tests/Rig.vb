@@ -99,17 +99,17 @@ Public Class Rig
                                               {GetType(IO.Ports.SerialDataReceivedEventArgs)}, Nothing).Invoke(Form.ConPort, {Nothing})
     End Sub
 
-    'Waits for the VMU explorer that the form starts, closes it, and gives its command line.
+    'Waits for the VMU explorer that the form starts, closes it, and gives its command line, each argument followed by "|".
     Public Shared Function CloseExplorer() As Task(Of String)
         Return Task.Run(Function()
                             Dim deadline = Date.Now.AddSeconds(60)
                             While Date.Now < deadline
                                 For Each proc In Directory.GetDirectories("/proc").Where(Function(d) Char.IsDigit(Path.GetFileName(d)(0)))
                                     Dim line = ""
-                                    Try : line = File.ReadAllText(proc + "/cmdline").Replace(vbNullChar, " ") : Catch : End Try
+                                    Try : line = File.ReadAllText(proc + "/cmdline").Replace(vbNullChar, "|") : Catch : End Try
                                     If line.Contains("vmuexplorer.exe") Then
                                         Threading.Thread.Sleep(1000)
-                                        Process.GetProcessById(CInt(Path.GetFileName(proc))).Kill()
+                                        Try : Process.GetProcessById(CInt(Path.GetFileName(proc))).Kill() : Catch : End Try 'it may have ended
                                         Return line
                                     End If
                                 Next

@@ -9,7 +9,7 @@ Public Class VmuTests
 
     'Saves through the menu into a new file; gives the explorer's command line.
     Private Shared Function Save(rig As Rig) As String
-        rig.FilePath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "saved.vmu")
+        rig.FilePath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "saved card.vmu")
         File.Delete(rig.FilePath)
         Dim explorer = Rig.CloseExplorer()
         rig.Form.SaveVMUMenuItem.PerformClick()
@@ -24,7 +24,7 @@ Public Class VmuTests
             Dim explorer = Save(rig)
             Assert.Equal(File.ReadAllBytes(original), File.ReadAllBytes(rig.FilePath))
             Assert.Contains("Checksum retries: 0|VMU saved successfully", rig.Dialogs)
-            Assert.Contains("vmuexplorer.exe " + rig.FilePath, explorer)
+            Assert.Contains("vmuexplorer.exe|" + rig.FilePath + "|", explorer)
             Assert.Equal(1, rig.SaidCount("save: ended"))
         End Using
     End Sub
@@ -55,7 +55,7 @@ Public Class VmuTests
             rig.FilePath = Card(1)
             Dim explorer = Rig.CloseExplorer()
             form.ViewVMUMenuItem.PerformClick()
-            Assert.Contains("vmuexplorer.exe " + rig.FilePath, explorer.Result)
+            Assert.Contains("vmuexplorer.exe|" + rig.FilePath + "|", explorer.Result)
             Assert.Equal({"Open VMU|" + rig.FilePath}, rig.Dialogs)
             Assert.Equal(New Size(331, 392), form.Size)
             Assert.False(File.Exists("vmuexplorer.exe"))
