@@ -342,8 +342,11 @@ Public Class MainForm
                     ConPort.Write(buffer, 0, buffer.Length)
                     Try
                         ' Waits for a whole 21-byte frame, so the ReadByte calls below do not stop
-                        ' mid-frame.
+                        ' mid-frame. No frame within the read timeout ends the restore with an error.
+                        Dim waited As Stopwatch = Stopwatch.StartNew()
                         While ConPort.BytesToRead < 21
+                            If waited.ElapsedMilliseconds > ConPort.ReadTimeout Then Throw New TimeoutException("No response from controller")
+                            Threading.Thread.Sleep(1)
                         End While
                         For j = 0 To 20
                             ' con_data is filled directly because the handler is detached during
@@ -354,13 +357,13 @@ Public Class MainForm
                             ' BitConverter reads the pair little-endian, so byte 20 is the low
                             ' byte and byte 19 the high byte of the echoed block number. For
                             ' example, 0 and 5 give 5. Only a matching echo advances i. Any other
-                            ' reply, or a read timeout swallowed below, resends the same block.
+                            ' reply resends the same block.
                             If BitConverter.ToInt16({con_data(20), con_data(19)}, 0) = i Then 'Ack block No and increment only on success
                                 i += 1
                                 Threading.Thread.Sleep(25) 'Increased response timing - saving can be slow.
                             End If
                         End If
-                    Catch temp As Exception
+                    Catch temp As Exception When TypeOf temp IsNot TimeoutException
                     End Try
 
                     VMUProgress.Position = i
@@ -388,6 +391,9 @@ Public Class MainForm
             VMUProgress.Position = 0
             VMUProgress.Text = "Idle"
             Refresh()
+            ' A file refused before the RemoveHandler above leaves the handler attached, so it is
+            ' detached first and never subscribed twice.
+            RemoveHandler ConPort.DataReceived, AddressOf ConPort_DataReceived
             AddHandler ConPort.DataReceived, AddressOf ConPort_DataReceived
         End Try
     End Sub

@@ -45,6 +45,14 @@ Public Class VmuTests
             Assert.True(Rig.Pump(Function() rig.SaidCount("restore: ended, 256 blocks stored") = 1))
             Save(rig)
             Assert.Equal(File.ReadAllBytes(second), File.ReadAllBytes(rig.FilePath))
+
+            rig.StopController()
+            rig.FilePath = second
+            Using watchdog As New Threading.Timer(Sub() form.ConPort.Close(), Nothing, 15000, Threading.Timeout.Infinite) 'ends a wait that never would
+                form.RestoreVMUMenuItem.PerformClick()
+            End Using
+            Assert.Equal("Error|No response from controller", rig.Dialogs.Last())
+            Assert.Equal("Idle", form.VMUProgress.Text)
         End Using
     End Sub
 
