@@ -35,8 +35,8 @@ Public Class MainForm
 
     Public Declare Auto Function SetParent Lib "user32.dll" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Integer
     Public Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    Public Declare Auto Function SetWindowLong Lib "user32" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Long
-    Public Declare Auto Function GetWindowLong Lib "user32" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As Long
+    Public Declare Auto Function SetWindowLong Lib "user32" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+    Public Declare Auto Function GetWindowLong Lib "user32" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As Integer
 
     'Load event handler
     Private Sub MainForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
