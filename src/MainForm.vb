@@ -330,10 +330,10 @@ Public Class MainForm
                         buffer(12 + k) = vmu_data((i * 512) + k)
                     Next
                     'Checksum
-                    Dim chksm_val As Byte = CByte(0)
+                    Dim chksm_val As Byte = 0
                     ' The XOR covers all 524 bytes before the last, header included.
                     For k = 0 To buffer.Length - 2
-                        chksm_val = CByte(chksm_val Xor buffer(k))
+                        chksm_val = chksm_val Xor buffer(k)
                     Next
                     buffer(buffer.Length - 1) = chksm_val
 
@@ -480,7 +480,7 @@ Public Class MainForm
         ' The checksum covers bytes 0 to 19 and goes in byte 20, so every field above must be set
         ' before this loop.
         For k = 0 To 19
-            chksum = CByte(chksum Xor buffer(k))
+            chksum = chksum Xor buffer(k)
         Next
         buffer(20) = chksum
         Dim packet(524) As Byte
@@ -503,7 +503,7 @@ Public Class MainForm
         For i = 0 To buffer.Length - 2
             checksum = checksum Xor buffer(i)
         Next
-        buffer(buffer.Length - 1) = CByte(checksum)
+        buffer(buffer.Length - 1) = checksum
 
         For i = 0 To buffer.Length - 1
             packet(i) = buffer(i)
@@ -747,7 +747,7 @@ Public Class MainForm
 
     'Checks whether UART frame is intact
     Private Function CheckUARTFrame(ByVal data() As Byte) As Boolean
-        Dim checksum As Byte = CType(0, Byte)
+        Dim checksum As Byte = 0
         ' The frame length comes from byte 0. With data(0) = 3 the XOR covers bytes 0 to 15 and
         ' the checksum sits at byte 16 of the 21-byte frame. Callers test data(0) = 3 first, which
         ' keeps the index inside the array.
@@ -759,7 +759,7 @@ Public Class MainForm
 
     'VMU data checksum check
     Private Function RxDataIsValid(ByVal data() As Byte) As Boolean
-        Dim chksum As Byte = CType(0, Byte)
+        Dim chksum As Byte = 0
         For i = 0 To 511
             chksum = chksum Xor data(i)
         Next
@@ -807,7 +807,7 @@ Public Class MainForm
                 Me.Top = Screen.PrimaryScreen.Bounds.Height / 2 - Me.Height / 2
                 SetParent(MyProcess.MainWindowHandle, Me.Handle)
                 SendMessage(MyProcess.MainWindowHandle, WM_SYSCOMMAND, SC_MAXIMIZE, 0)
-                SetWindowLong(MyProcess.MainWindowHandle, GWL_STYLE, CInt(GetWindowLong(MyProcess.MainWindowHandle, GWL_STYLE) + WS_DLGFRAME))
+                SetWindowLong(MyProcess.MainWindowHandle, GWL_STYLE, GetWindowLong(MyProcess.MainWindowHandle, GWL_STYLE) + WS_DLGFRAME)
 
                 ' This blocks the UI thread until the explorer exits, so the form, timer and pad
                 ' display do not update meanwhile.
