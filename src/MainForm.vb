@@ -363,7 +363,7 @@ Public Class MainForm
                                 Threading.Thread.Sleep(25) 'Increased response timing - saving can be slow.
                             End If
                         End If
-                    Catch temp As Exception When TypeOf temp IsNot TimeoutException
+                    Catch ex As Exception When TypeOf ex IsNot TimeoutException
                     End Try
 
                     VMUProgress.Position = i
@@ -399,7 +399,7 @@ Public Class MainForm
     End Sub
 
     'View VMU menu click event handler
-    Private Sub ViewVMUMenuItem_Click_1(sender As Object, e As EventArgs) Handles ViewVMUMenuItem.Click
+    Private Sub ViewVMUMenuItem_Click(sender As Object, e As EventArgs) Handles ViewVMUMenuItem.Click
         OpenVMUExplorer("")
     End Sub
 
@@ -589,11 +589,11 @@ Public Class MainForm
                 ' from its caption: a caption ending in "(COM7)" gives "COM7". Returns "" when
                 ' nothing matches or the query fails.
                 If Queryobj.GetPropertyValue("PNPDeviceID").ToString().Contains(deviceAddress) Then
-                    Dim deviceID As String = Queryobj.GetPropertyValue("Caption").ToString()
-                    Dim comStartIndex As Integer = deviceID.LastIndexOf("(COM")
+                    Dim caption As String = Queryobj.GetPropertyValue("Caption").ToString()
+                    Dim comStartIndex As Integer = caption.LastIndexOf("(COM")
                     ' The test > 0 also rejects a caption that begins with "(COM".
                     If (comStartIndex > 0) Then
-                        Return deviceID.Substring(comStartIndex).Replace("(", String.Empty).Replace(")", String.Empty)
+                        Return caption.Substring(comStartIndex).Replace("(", String.Empty).Replace(")", String.Empty)
                     End If
                 End If
             Next
